@@ -1,3 +1,11 @@
+Option Strict Off
+Option Explicit On
+
+Imports System
+Imports System.Web.Services
+Imports System.Web.Services.Protocols
+Imports System.Xml.Serialization
+
 Namespace DynamicsEE
     
     ''' <summary>
@@ -202,6 +210,10 @@ Namespace DynamicsEE
         End Function
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.2053.0")>  _
+    Public Delegate Sub GetInfoFileCompletedEventHandler(ByVal sender As Object, ByVal e As GetInfoFileCompletedEventArgs)
+    
     ''' <summary>
     ''' Carries one finished GetInfoFile call. The results keep the same index layout as the
     ''' synchronous call.
@@ -243,6 +255,10 @@ Namespace DynamicsEE
         End Property
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.2053.0")>  _
+    Public Delegate Sub GetTermstructureFileCompletedEventHandler(ByVal sender As Object, ByVal e As GetTermstructureFileCompletedEventArgs)
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.2053.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
@@ -279,6 +295,10 @@ Namespace DynamicsEE
             End Get
         End Property
     End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.2053.0")>  _
+    Public Delegate Sub GetPrognosisFileCompletedEventHandler(ByVal sender As Object, ByVal e As GetPrognosisFileCompletedEventArgs)
     
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.7.2053.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
