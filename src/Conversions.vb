@@ -49,7 +49,7 @@ Public Class Conversions
                     inputline = inputline.Replace("  ", " ")
                 Loop While oldlength <> inputline.Length
                 Dim fields() As String = inputline.Split(" "c)
-                Dim zeit = DateTime.Parse(fields(0))
+                Dim zeit = DateTime.Parse(fields(0), New System.Globalization.CultureInfo("de-DE"))
                 ' Example: 01.10.2013 00:00 becomes 02.10.2013 06:00.
                 zeit = zeit.AddDays(1).AddHours(6)
                 Dim value As String
@@ -57,9 +57,9 @@ Public Class Conversions
                 sw.WriteLine(zeit.ToString("dd.MM.yyyy HH:mm") & ";" & value)
                 inputline = sr.ReadLine
             Catch ex As Exception
-                Console.WriteLine("Error during file conversion in line '':" & ex.Message & " - exit code -999")
+                Console.WriteLine("Error during file conversion in line '" & inputline & "':" & ex.Message & " - exit code -999")
                 Environment.ExitCode = -999
-                End
+                Environment.Exit(Environment.ExitCode)
             End Try
         End While
         sw.Flush()

@@ -148,8 +148,8 @@ Module WebServiceSample
         Catch ex As Exception
 
             ' Exceptions from the service call, saving or conversion all end with exit code -999.
-            ' QuitError's End stops the process without raising an exception, so earlier QuitError
-            ' calls never arrive here.
+            ' QuitError's Environment.Exit stops the process without raising an exception, so
+            ' earlier QuitError calls never arrive here.
             QuitError(ex.Message, CStr(-999))
 
         End Try
@@ -319,16 +319,15 @@ Module WebServiceSample
 
                 End Select
 
-                ' This runs after every argument, so the date substituted is the trading day known
-                ' at that moment. TradingDay must come before Filename on the command line to take
-                ' effect, otherwise today's date is used. Only the exact lowercase "{tradingday}"
-                ' is replaced, e.g. 31.12.2012 becomes "2012-12-31".
-                If _Filename.ToLower.Contains("{tradingday}") Then
-                    _Filename = _Filename.Replace("{tradingday}", _TradingDay.ToString("yyyy-MM-dd"))
-                End If
-
             End If
         Next
+
+        ' This runs once all arguments are read, so the trading day is substituted wherever
+        ' TradingDay stands on the command line. "{tradingday}" is replaced whatever its case,
+        ' e.g. 31.12.2012 becomes "2012-12-31".
+        If _Filename.ToLower.Contains("{tradingday}") Then
+            _Filename = Regex.Replace(_Filename, "\{tradingday\}", _TradingDay.ToString("yyyy-MM-dd"), RegexOptions.IgnoreCase)
+        End If
 
         Console.WriteLine("Paramters --> Command:    " & _Command)
         Console.WriteLine("              Username:   " & _Username)
@@ -359,7 +358,7 @@ Module WebServiceSample
         ' "-12 " gives -12. A code with no leading number gives 0. Math.Min keeps Substring in
         ' range for codes shorter than four characters.
         System.Environment.ExitCode = CInt(Val(code.Substring(0, Math.Min(4, code.Length))))
-        End
+        System.Environment.Exit(System.Environment.ExitCode)
     End Sub
 
 
