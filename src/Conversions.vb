@@ -42,18 +42,18 @@ Public Class Conversions
         While Trim(inputline) <> ""
             Try
                 Dim oldlength As Integer
-                ' Collapses space runs so Split gives the date in fields(0) and the value in
-                ' fields(1).
+                ' Collapses space runs so Split gives the date in fields(0), the time of day in
+                ' fields(1) and the value in fields(2).
                 Do
                     oldlength = inputline.Length
                     inputline = inputline.Replace("  ", " ")
                 Loop While oldlength <> inputline.Length
                 Dim fields() As String = inputline.Split(" "c)
-                Dim zeit = DateTime.Parse(fields(0), New System.Globalization.CultureInfo("de-DE"))
+                Dim zeit = DateTime.Parse(fields(0) & " " & fields(1), New System.Globalization.CultureInfo("de-DE"))
                 ' Example: 01.10.2013 00:00 becomes 02.10.2013 06:00.
                 zeit = zeit.AddDays(1).AddHours(6)
                 Dim value As String
-                value = fields(1).Replace(",", ".")
+                value = fields(2).Replace(",", ".")
                 sw.WriteLine(zeit.ToString("dd.MM.yyyy HH:mm") & ";" & value)
                 inputline = sr.ReadLine
             Catch ex As Exception

@@ -168,9 +168,6 @@ Module WebServiceSample
             ' success message in Main prints _Filename as given.
             filename = filename.ToLower
 
-            ' FileMode.Create overwrites an existing file of the same name.
-            Dim fs As FileStream = New FileStream(_Folder & "\" & filename, FileMode.Create)
-
             If _Conversion <> "" Then
                 Console.WriteLine("Applying conversion... " & _Conversion)
                 Dim cont() As Byte
@@ -178,14 +175,16 @@ Module WebServiceSample
                 ' saved.
                 cont = Conversions.Convert(content, filename, _Conversion)
                 Console.WriteLine("Saving converted file...")
-                fs.Write(cont, 0, cont.Length)
+                content = cont
             Else
                 Console.WriteLine("Saving file...")
-                fs.Write(content, 0, content.Length)
             End If
 
-            fs.Flush()
-            fs.Close()
+            ' Opened only once the conversion has run, so a failed conversion leaves an existing
+            ' file alone. FileMode.Create overwrites an existing file of the same name.
+            Using fs As FileStream = New FileStream(_Folder & "\" & filename, FileMode.Create)
+                fs.Write(content, 0, content.Length)
+            End Using
 
         End If
 
@@ -283,11 +282,11 @@ Module WebServiceSample
                     Case "market"
                         _Market = parts(1)
                     Case "tradingday"
-                        ' If parsing fails, TryParseExact sets _TradingDay to Date.MinValue
-                        ' instead of keeping today's date, and no error is reported.
-                        Date.TryParseExact(parts(1), "dd.MM.yyyy", _
+                        ' A value not in the form dd.MM.yyyy ends the run with exit code -999.
+                        If Not Date.TryParseExact(parts(1), "dd.MM.yyyy", _
                             New System.Globalization.CultureInfo("de-DE"), _
-                            System.Globalization.DateTimeStyles.None, _TradingDay)
+                            System.Globalization.DateTimeStyles.None, _TradingDay) Then _
+                            QuitError("Invalid command line parametervalue '" & param & "'", CType(-999, String))
                     Case "infotype"
                         _InfoType = parts(1)
                     Case "subset"

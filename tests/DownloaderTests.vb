@@ -67,11 +67,11 @@ Public Class DownloaderTests
     Public Sub ConversionSavesTheConvertedFile()
         _Fixture.AddData("DirectAccessEE", "Info_Czechia_20131014.txt",
                          "h1" & vbLf & "h2" & vbLf & "h3" & vbLf & "h4" & vbLf & "h5" & vbLf &
-                         "01.10.2013   12,5" & vbLf & "13.10.2013 7,25" & vbLf & vbLf & "14.10.2013 1,0" & vbLf)
+                         "01.10.2013 00:00   12,5" & vbLf & "13.10.2013 05:00 7,25" & vbLf & vbLf & "14.10.2013 00:00 1,0" & vbLf)
         Dim folder As String = _Fixture.NewFolder()
         Dim result = _Fixture.Run("GetInfoFile Conversion=GasEndTSInclHoursCSV Market=Czechia TradingDay=14.10.2013 Folder=" & folder & _Login)
         Assert.Equal(0, result.ExitCode)
-        Assert.Equal(New String() {"02.10.2013 06:00;12.5", "14.10.2013 06:00;7.25"},
+        Assert.Equal(New String() {"02.10.2013 06:00;12.5", "14.10.2013 11:00;7.25"},
                      File.ReadAllLines(Path.Combine(folder, "info_czechia_20131014.txt")))
     End Sub
 
@@ -124,6 +124,7 @@ Public Class DownloaderTests
     Public Sub InvalidParametersAndCommandsExitWithMinus999()
         Assert.Equal(ExitCodeOf(-999), _Fixture.Run("GetInfoFile Colour=red").ExitCode)
         Assert.Equal(ExitCodeOf(-999), _Fixture.Run("GetInfoFile Market=").ExitCode)
+        Assert.Equal(ExitCodeOf(-999), _Fixture.Run("GetInfoFile TradingDay=31/12/2012" & _Login).ExitCode)
         Dim unknownCommand = _Fixture.Run("Command=GetEverything")
         Assert.Equal(ExitCodeOf(-999), unknownCommand.ExitCode)
         Assert.Contains("USAGE: downloader.exe", unknownCommand.Output)
@@ -131,14 +132,14 @@ Public Class DownloaderTests
 
     <Fact>
     Public Sub ConversionErrors()
-        _Fixture.AddData("DirectAccessEE", "Info_Latvia_20121231.txt", "h1" & vbLf & "h2" & vbLf & "h3" & vbLf & "h4" & vbLf & "h5" & vbLf & "32.12.2012 1,0" & vbLf)
+        _Fixture.AddData("DirectAccessEE", "Info_Latvia_20121231.txt", "h1" & vbLf & "h2" & vbLf & "h3" & vbLf & "h4" & vbLf & "h5" & vbLf & "32.12.2012 00:00 1,0" & vbLf)
         Dim folder As String = _Fixture.NewFolder()
         Dim unknown = _Fixture.Run("GetInfoFile Conversion=nope Market=Latvia TradingDay=31.12.2012 Folder=" & folder & _Login)
         Assert.Equal(ExitCodeOf(-998), unknown.ExitCode)
         Assert.Empty(Directory.GetFiles(folder))
         Dim badRow = _Fixture.Run("GetInfoFile Conversion=GasEndTSInclHoursCSV Market=Latvia TradingDay=31.12.2012 Folder=" & folder & _Login)
         Assert.Equal(ExitCodeOf(-999), badRow.ExitCode)
-        Assert.Contains("in line '32.12.2012 1,0'", badRow.Output)
+        Assert.Contains("in line '32.12.2012 00:00 1,0'", badRow.Output)
     End Sub
 
 End Class
