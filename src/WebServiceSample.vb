@@ -170,12 +170,10 @@ Module WebServiceSample
 
             If _Conversion <> "" Then
                 Console.WriteLine("Applying conversion... " & _Conversion)
-                Dim cont() As Byte
                 ' The conversion receives the original downloaded bytes, and only its result is
                 ' saved.
-                cont = Conversions.Convert(content, filename, _Conversion)
+                content = Conversions.Convert(content, filename, _Conversion)
                 Console.WriteLine("Saving converted file...")
-                content = cont
             Else
                 Console.WriteLine("Saving file...")
             End If
