@@ -33,7 +33,6 @@ Module WebServiceSample
         Dim OKReturnCode As String = "OK"
         Dim retCode As String = ""
 
-        Dim responseMessage As String
         Dim content() As Byte
 
         Dim proxy As WebProxy
@@ -50,8 +49,6 @@ Module WebServiceSample
         ' WebRequest.DefaultWebProxy is set here, before any service call below, so the requests
         ' of both service clients go through it.
         If My.Settings.UseProxy Then
-
-            Dim proxyPort As String = CStr(My.Settings.ProxyPort)
 
             ' An empty server name means the logged-on user's system proxy with their default
             ' network credentials.
@@ -77,7 +74,6 @@ Module WebServiceSample
         End If
 
 
-        responseMessage = ""
         content = Nothing
 
         Try
