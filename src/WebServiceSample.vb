@@ -136,7 +136,7 @@ Module WebServiceSample
                 Case Else
                     PrintUsage()
                     ' -999 is the exit code for an unknown command.
-                    QuitError("Invalid command provided.", CType(-999, String))
+                    QuitError("Invalid command provided.", "-999")
             End Select
 
             Console.WriteLine("File '" & _Folder & "\" & _Filename & "' downloaded.")
@@ -146,7 +146,7 @@ Module WebServiceSample
             ' Exceptions from the service call, saving or conversion all end with exit code -999.
             ' QuitError's Environment.Exit stops the process without raising an exception, so
             ' earlier QuitError calls never arrive here.
-            QuitError(ex.Message, CStr(-999))
+            QuitError(ex.Message, "-999")
 
         End Try
 
@@ -255,11 +255,11 @@ Module WebServiceSample
 
                 ' A value that itself contains "=" splits into three or more parts and is
                 ' rejected.
-                Dim parts() As String = param.Split(CType("=", Char))
+                Dim parts() As String = param.Split("="c)
                 If (parts.Length <> 2) Then
-                    QuitError("Invalid command line parameter '" & param & "'", CType(-999, String))
+                    QuitError("Invalid command line parameter '" & param & "'", "-999")
                 ElseIf parts(1).Trim.Length = 0 Then
-                    QuitError("Invalid command line parametervalue '" & param & "'", CType(-999, String))
+                    QuitError("Invalid command line parametervalue '" & param & "'", "-999")
                 End If
 
                 Select Case parts(0).ToLower
@@ -280,7 +280,7 @@ Module WebServiceSample
                         If Not Date.TryParseExact(parts(1), "dd.MM.yyyy", _
                             New System.Globalization.CultureInfo("de-DE"), _
                             System.Globalization.DateTimeStyles.None, _TradingDay) Then _
-                            QuitError("Invalid command line parametervalue '" & param & "'", CType(-999, String))
+                            QuitError("Invalid command line parametervalue '" & param & "'", "-999")
                     Case "infotype"
                         _InfoType = parts(1)
                     Case "subset"
@@ -306,9 +306,9 @@ Module WebServiceSample
                         ' is downloaded.
                         If Not (Conversions.IsKnown(_Conversion)) Then _
                             QuitError("Invalid conversion type: '" & _Conversion & _
-                                      "' is unknown.", CType(-998, String))
+                                      "' is unknown.", "-998")
                     Case Else
-                        QuitError("Invalid command line parameter '" & param & "'", CType(-999, String))
+                        QuitError("Invalid command line parameter '" & param & "'", "-999")
 
                 End Select
 
