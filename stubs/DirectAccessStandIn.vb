@@ -47,16 +47,16 @@ Module StandIn
         Dim request As New XmlDocument()
         request.Load(context.Request.InputStream)
         Dim body As XmlElement = CType(request.GetElementsByTagName("Body", "http://schemas.xmlsoap.org/soap/envelope/")(0), XmlElement)
-        Dim call_ As XmlElement = CType(body.SelectSingleNode("*"), XmlElement)
+        Dim operation As XmlElement = CType(body.SelectSingleNode("*"), XmlElement)
         Dim values As New Dictionary(Of String, String)
-        For Each value As XmlElement In call_.SelectNodes("*")
+        For Each value As XmlElement In operation.SelectNodes("*")
             values(value.LocalName) = value.InnerText
         Next
 
         ' xs:dateTime starts with yyyy-MM-dd, whatever the offset that follows.
         Dim day As String = values("TradingDay").Substring(0, 10).Replace("-", "")
         Dim filename As String
-        Select Case call_.LocalName
+        Select Case operation.LocalName
             Case "GetInfoFile"
                 filename = "Info_" & values("Market") & "_" & day
             Case "GetTermstructureFile"
@@ -65,7 +65,7 @@ Module StandIn
                 filename = "Prognosis_" & values("MarketName") & "_" & values("InfoType") & "_" & _
                            values("Subset") & "_" & day & If(XmlConvert.ToBoolean(values("Cyclic")), "_cyclic", "")
             Case Else
-                Throw New InvalidOperationException("Unknown operation " & call_.LocalName)
+                Throw New InvalidOperationException("Unknown operation " & operation.LocalName)
         End Select
         filename &= "." & values("Extension")
 
@@ -81,7 +81,7 @@ Module StandIn
             retCode = "OK"
         End If
 
-        Dim line As New StringBuilder(service & " " & call_.LocalName)
+        Dim line As New StringBuilder(service & " " & operation.LocalName)
         For Each pair As KeyValuePair(Of String, String) In values
             If pair.Key <> "Password" Then line.Append(" " & pair.Key & "=" & pair.Value)
         Next
@@ -92,14 +92,14 @@ Module StandIn
         Using writer As XmlWriter = XmlWriter.Create(context.Response.OutputStream, New XmlWriterSettings With {.Encoding = New UTF8Encoding(False)})
             writer.WriteStartElement("soap", "Envelope", soap)
             writer.WriteStartElement("Body", soap)
-            writer.WriteStartElement(call_.LocalName & "Response", call_.NamespaceURI)
+            writer.WriteStartElement(operation.LocalName & "Response", operation.NamespaceURI)
             If content IsNot Nothing Then
-                writer.WriteStartElement(call_.LocalName & "Result", call_.NamespaceURI)
+                writer.WriteStartElement(operation.LocalName & "Result", operation.NamespaceURI)
                 writer.WriteBase64(content, 0, content.Length)
                 writer.WriteEndElement()
-                writer.WriteElementString("ProposedFileName", call_.NamespaceURI, filename)
+                writer.WriteElementString("ProposedFileName", operation.NamespaceURI, filename)
             End If
-            writer.WriteElementString("retCode", call_.NamespaceURI, retCode)
+            writer.WriteElementString("retCode", operation.NamespaceURI, retCode)
             writer.WriteEndDocument()
         End Using
     End Sub
