@@ -18,40 +18,37 @@ Public Class DownloaderTests
         Return code And 255
     End Function
 
+    ''' <summary>
+    ''' Serves content as dataFile, runs the program with the arguments and the login, and checks
+    ''' that it succeeds and saves the content as savedFile.
+    ''' </summary>
+    Private Sub AssertSaved(ByVal service As String, ByVal dataFile As String, ByVal content As String,
+                            ByVal arguments As String, ByVal savedFile As String)
+        _Fixture.AddData(service, dataFile, content)
+        Dim folder As String = _Fixture.NewFolder()
+        Dim result = _Fixture.Run(arguments & " Folder=" & folder & _Login)
+        Assert.Equal(0, result.ExitCode)
+        Assert.Equal(content, File.ReadAllText(Path.Combine(folder, savedFile)))
+    End Sub
+
     <Fact>
     Public Sub GetInfoFileSavesTheProposedFileLowercasedInFolder()
-        _Fixture.AddData("DirectAccessEE", "Info_Austria_20121231.txt", "info EE")
-        Dim folder As String = _Fixture.NewFolder()
-        Dim result = _Fixture.Run("GetInfoFile Market=Austria TradingDay=31.12.2012 Folder=" & folder & _Login)
-        Assert.Equal(0, result.ExitCode)
-        Assert.Equal("info EE", File.ReadAllText(Path.Combine(folder, "info_austria_20121231.txt")))
+        AssertSaved("DirectAccessEE", "Info_Austria_20121231.txt", "info EE", "GetInfoFile Market=Austria TradingDay=31.12.2012", "info_austria_20121231.txt")
     End Sub
 
     <Fact>
     Public Sub EEVersionFalseDownloadsThroughTheOriginalService()
-        _Fixture.AddData("DirectAccess", "Info_France_20121231.txt", "info original")
-        Dim folder As String = _Fixture.NewFolder()
-        Dim result = _Fixture.Run("GetInfoFile EE_Version=false Market=France TradingDay=31.12.2012 Folder=" & folder & _Login)
-        Assert.Equal(0, result.ExitCode)
-        Assert.Equal("info original", File.ReadAllText(Path.Combine(folder, "info_france_20121231.txt")))
+        AssertSaved("DirectAccess", "Info_France_20121231.txt", "info original", "GetInfoFile EE_Version=false Market=France TradingDay=31.12.2012", "info_france_20121231.txt")
     End Sub
 
     <Fact>
     Public Sub GetTermstructureFileSendsInfoType()
-        _Fixture.AddData("DirectAccessEE", "Termstructure_Italy_PEAK_20130102.csv", "term")
-        Dim folder As String = _Fixture.NewFolder()
-        Dim result = _Fixture.Run("GetTermstructureFile Market=Italy InfoType=PEAK Extension=csv TradingDay=02.01.2013 Folder=" & folder & _Login)
-        Assert.Equal(0, result.ExitCode)
-        Assert.Equal("term", File.ReadAllText(Path.Combine(folder, "termstructure_italy_peak_20130102.csv")))
+        AssertSaved("DirectAccessEE", "Termstructure_Italy_PEAK_20130102.csv", "term", "GetTermstructureFile Market=Italy InfoType=PEAK Extension=csv TradingDay=02.01.2013", "termstructure_italy_peak_20130102.csv")
     End Sub
 
     <Fact>
     Public Sub GetPrognosisFileSendsInfoTypeSubsetAndCyclic()
-        _Fixture.AddData("DirectAccessEE", "Prognosis_Spain_BASE_Hours_20130102_cyclic.txt", "prognosis")
-        Dim folder As String = _Fixture.NewFolder()
-        Dim result = _Fixture.Run("GetPrognosisFile Market=Spain InfoType=BASE Subset=Hours Cyclic=ja TradingDay=02.01.2013 Folder=" & folder & _Login)
-        Assert.Equal(0, result.ExitCode)
-        Assert.Equal("prognosis", File.ReadAllText(Path.Combine(folder, "prognosis_spain_base_hours_20130102_cyclic.txt")))
+        AssertSaved("DirectAccessEE", "Prognosis_Spain_BASE_Hours_20130102_cyclic.txt", "prognosis", "GetPrognosisFile Market=Spain InfoType=BASE Subset=Hours Cyclic=ja TradingDay=02.01.2013", "prognosis_spain_base_hours_20130102_cyclic.txt")
     End Sub
 
     <Fact>
